@@ -591,8 +591,8 @@ Public Class Form1
         End Try
         Try
             NomRegKey = "Software\Bravitor\SendMailV3"
-            StrClef = "YOUR_ENCRYPTION_KEY"
-            StrId = "YOUR_ENCRYPTION_ID"
+            StrClef = "SendMailV3.Bravitor.Clef-de-chiffrement.MP"
+            StrId = "06101704121933151402303429031125321322212628230708183637270120053124093516"
             LectureRegistre(NomRegKey)
             ' "AUCUN" means no server is set under NomRegKey. Settings are then read from the
             ' older key and, if found, copied to NomRegKey.

@@ -168,7 +168,7 @@ Module SendMailV3
             Exit Sub
         End Try
         RegKeyCurrentUser.SetValue("Serveur", ServeurSmtp, RegistryValueKind.String)
-        RegKeyCurrentUser.SetValue("Port", PortSmtp, RegistryValueKind.String)
+        RegKeyCurrentUser.SetValue("Port", CStr(PortSmtp), RegistryValueKind.String)
         RegKeyCurrentUser.SetValue("ChkSecure", SecureSmtp)
         RegKeyCurrentUser.SetValue("UseSSL", UseSSL)
         RegKeyCurrentUser.SetValue("ChkCertificateRevocation", ChkCertificateRevocation)
