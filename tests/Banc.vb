@@ -18,8 +18,11 @@ Friend Module Banc
     Public ATick As Action
     Private ReadOnly Repondus As New HashSet(Of Form)
 
-    Public Function Formulaires() As Global.SendMailV3.My.MyProject.MyForms
-        Return Global.SendMailV3.My.MyProject.Forms
+    ''' <summary>The parameters window of this thread (its default instance), shown.</summary>
+    Public Function FenetreParametres() As Global.SendMailV3.frmParam
+        Dim P = Global.SendMailV3.My.MyProject.Forms.frmParam
+        P.Show()
+        Return P
     End Function
     Public Sub EffaceRegistre()
         Registry.CurrentUser.DeleteSubKeyTree("Software\Bravitor", False)
@@ -36,7 +39,7 @@ Friend Module Banc
                                   AddHandler Minuterie.Tick, AddressOf Repond
                                   Minuterie.Start()
                                   Try
-                                      Dim F = Formulaires().Form1
+                                      Dim F = Global.SendMailV3.My.MyProject.Forms.Form1
                                       F.Encours = True
                                       F.Show()
                                       Corps(F)
@@ -105,7 +108,7 @@ Friend Module Banc
     Public Function Lot(ByVal Attente As Integer, ByVal ParamArray Mails As XElement()) As String
         Return Lot(<SendMailV3 Expediteur="expediteur@sendmail.example" Attente=<%= Attente %> DeletePJ="False"><%= Mails %></SendMailV3>)
     End Function
-    ''' <summary>The mail nodes of the tree: their text, their lines, and whether they are red.</summary>
+    ''' <summary>The mail nodes of the tree, and the lines under one.</summary>
     Public Function Noeuds(ByVal F As Global.SendMailV3.Form1) As List(Of TreeNode)
         Return F.TrV1.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode).ToList()
     End Function

@@ -94,8 +94,7 @@ Public Class EnvoiTests
     Public Sub EnvoiMailDeTest_LivreLeDiagnosticALAdresseDeTest()
         Using Peer As New SmtpPeer()
             Fenetre(Sub(F)
-                        Dim P = Formulaires().frmParam
-                        P.Show()
+                        Dim P = FenetreParametres()
                         P.ServeurTxt.Text = "127.0.0.1"
                         P.PortTxt.Text = Peer.Port
                         P.TxtMail.Text = "test@sendmail.example"

@@ -11,8 +11,7 @@ Public Class LancementTests
         Public Sub New()
             EffaceRegistre()
             Fenetre(Sub(F)
-                        Dim P = Formulaires().frmParam
-                        P.Show()
+                        Dim P = FenetreParametres()
                         Remplit(P, "127.0.0.1", Peer.Port, "expediteur@sendmail.example", "Secret-42", "Secret-42")
                         P.BtnOK.PerformClick()
                     End Sub)

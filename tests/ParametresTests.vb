@@ -10,8 +10,7 @@ Public Class ParametresTests
     <Fact>
     Public Sub OK_SauveCeQueLectureRegistreRelit_LesControlesLaissentLeRegistre()
         Fenetre(Sub(F)
-                    Dim P = Formulaires().frmParam
-                    P.Show()
+                    Dim P = FenetreParametres()
                     Remplit(P, "smtp.sendmail.example", "587", "utilisateur", "Secret-42", "Secret-42")
                     P.ChkSSL.Checked = True
                     P.NumericUpDown.Value = 30
@@ -36,8 +35,7 @@ Public Class ParametresTests
     <Fact>
     Public Sub Configuration_NommeeEstListeeEtChoisieRemplitLEcran()
         Fenetre(Sub(F)
-                    Dim P = Formulaires().frmParam
-                    P.Show()
+                    Dim P = FenetreParametres()
                     Remplit(P, "bureau.sendmail.example", "465", "bureauuser", "Bureau-1", "Bureau-1")
                     P.CmbConfig.Text = "bureau"
                     P.BtnOK.PerformClick()
@@ -47,8 +45,7 @@ Public Class ParametresTests
                     P.BtnOK.PerformClick()
                 End Sub)
         Fenetre(Sub(F)
-                    Dim P = Formulaires().frmParam
-                    P.Show()
+                    Dim P = FenetreParametres()
                     Assert.Equal({"bureau"}, P.CmbConfig.Items.Cast(Of String))
                     Assert.Equal("maison.sendmail.example", P.ServeurTxt.Text)
                     P.CmbConfig.SelectedIndex = 0
