@@ -316,8 +316,8 @@ Public Class Form1
                 If StopEnvoi Then
                     StrNode = "Etape StopEnvoi"
                     If MsgBox("Voulez vous vraiment arréter l'envoi des mails", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes Then
-                        ' The next resume starts again at the current position.
-                        LastNumber = Gag1.Value
+                        ' The next resume starts at the mail after the one already sent.
+                        LastNumber = Gag1.Value + 1
                         RepriseEnvoiToolStripMenuItem.Visible = True
                         Exit For ' on arrete l'envoi
                     End If

@@ -31,7 +31,7 @@ Public Class EnvoiTests
     End Sub
 
     <Fact>
-    Public Sub StopEnvoi_ConfirmeArreteApresLeMailEnCours_RepriseRepartDeLaPositionGardee()
+    Public Sub StopEnvoi_ConfirmeArreteApresLeMailEnCours_RepriseEnvoieLesMailsRestants()
         Using Peer As New SmtpPeer()
             Parametres(Peer.Port)
             Dim Fichier = Lot(1, Mail("M1", "a@sendmail.example"), Mail("M2", "b@sendmail.example"), Mail("M3", "c@sendmail.example"))
@@ -46,10 +46,11 @@ Public Class EnvoiTests
                         Ouvre(F, Fichier)
                         Assert.Equal({"M1"}, Peer.Objets())
                         Assert.Equal({"Voulez vous vraiment arréter l'envoi des mails"}, Boites)
+                        Assert.Equal("Stop envoi par le menu, au mail numéro 1", Noeuds(F).Last().Text)
                         Assert.True(F.RepriseEnvoiToolStripMenuItem.Visible)
                         F.RepriseEnvoiToolStripMenuItem.PerformClick()
                     End Sub)
-            Assert.Equal({"M1", "M1", "M2", "M3"}, Peer.Objets())
+            Assert.Equal({"M1", "M2", "M3"}, Peer.Objets())
         End Using
     End Sub
 
