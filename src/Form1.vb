@@ -71,6 +71,7 @@ Public Class Form1
                 NewClientSmtp.Authenticate(UserName, UserPW)
             Catch ex As Exception
                 MessageLog("Authenticate Erreur = " & ex.Message, False, True)
+                NewClientSmtp.Dispose()
                 Exit Function
             End Try
         End If
@@ -146,7 +147,7 @@ Public Class Form1
                         ' which is reapplied when the client reconnects.
                         If TimeOut > RegTimeOut Then
                             RegTimeOut = TimeOut
-                            ClientSmtp.Timeout = RegTimeOut * 1000
+                            If ClientSmtp IsNot Nothing Then ClientSmtp.Timeout = RegTimeOut * 1000
                             MessageLog("New TimeOut " & TimeOut, False, False)
                         End If
                 End Select
@@ -265,7 +266,7 @@ Public Class Form1
                             My.Application.DoEvents()
                             ' The server may have dropped the link during the pause. The client is
                             ' rebuilt, and the larger batch timeout is applied again.
-                            If Not ClientSmtp.IsConnected Then
+                            If ClientSmtp Is Nothing OrElse Not ClientSmtp.IsConnected Then
                                 MessageLog("Relance connection ClientSMTP", False, False)
                                 Try
                                     ClientSmtp = ConnecteClientSMTP()

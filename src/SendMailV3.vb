@@ -120,6 +120,7 @@ Module SendMailV3
             Exit Function
         End Try
         LectureClefRegistre = RegKeyCurrentUser.GetSubKeyNames()
+        RegKeyCurrentUser.Close()
     End Function
     Sub MessageLog(ByVal Texte As String, Optional ByVal NewNode As Boolean = False, Optional ByVal Rouge As Boolean = False)
         Dim TextT As String = Now & " " & Texte
