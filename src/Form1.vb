@@ -124,14 +124,12 @@ Public Class Form1
         MessageLog("Port Smtp = " & PortSmtp, False, False)
         MessageLog("Utilise SSL = " & UseSSL, False, False)
         MessageLog("TimeOut " & RegTimeOut, False, False)
-        ' ChildNodes(1) is taken as the root, so the batch file needs exactly one node, usually
-        ' the XML declaration, before its root element. Maximum counts every child of the root,
-        ' not only Mail nodes.
-        MessageLog("Nombre de mail à envoyer = " & oXmlDoc.ChildNodes(1).ChildNodes.Count, False, False)
-        Gag1.Maximum = oXmlDoc.ChildNodes(1).ChildNodes.Count
+        ' Maximum counts every child of the root element, not only Mail nodes.
+        MessageLog("Nombre de mail à envoyer = " & oXmlDoc.DocumentElement.ChildNodes.Count, False, False)
+        Gag1.Maximum = oXmlDoc.DocumentElement.ChildNodes.Count
         Gag1.Value = 0 : Gag1.Visible = True
         Try
-            For Each EAttribut In oXmlDoc.ChildNodes(1).Attributes
+            For Each EAttribut In oXmlDoc.DocumentElement.Attributes
                 Select Case EAttribut.Name
                     Case "Expediteur"
                         Expediteur = EAttribut.InnerText
@@ -155,7 +153,7 @@ Public Class Form1
             MessageLog("Expediteur = " & Expediteur, False, False)
             MessageLog("Attente = " & Attente, False, False)
             MessageLog("DeletePJ = " & DeletePJ, False, False)
-            For Each ENode In oXmlDoc.ChildNodes(1).ChildNodes
+            For Each ENode In oXmlDoc.DocumentElement.ChildNodes
                 Select Case ENode.Name
                     Case "Mail"
                         Gag1.Value += 1
@@ -287,8 +285,9 @@ Public Class Form1
                                 MessageLog("Resultat=(" & StrResultat & ")", False, False)
                             End If
                             StrNode = "Etape DeletePJ"
-                            ' Attachments are deleted after the send attempt, whatever its result.
-                            If DeletePJ Then
+                            ' Attachments are deleted after the send attempt, unless it failed, so
+                            ' that the resume can send them.
+                            If DeletePJ And Not ErreurSend Then
                                 For Each NomPJ In LstPjJointes
                                     MessageLog("Suppression piece jointe " & NomPJ, False, False)
                                     DeleteFile(NomPJ)
@@ -309,8 +308,8 @@ Public Class Form1
                 ' the next mail.
                 If ErreurSend Then
                     MessageLog("ErreurSend=True", False, True)
-                    ' The next resume starts at the mail after the one whose send failed.
-                    LastNumber = Gag1.Value + 1
+                    ' The next resume starts at the mail whose send failed.
+                    LastNumber = Gag1.Value
                     RepriseEnvoiToolStripMenuItem.Visible = True
                     Exit For ' on arrete l'envoi
                 End If
@@ -322,6 +321,7 @@ Public Class Form1
                         RepriseEnvoiToolStripMenuItem.Visible = True
                         Exit For ' on arrete l'envoi
                     End If
+                    StopEnvoi = False
                 End If
             Next
         Catch ex As Exception
@@ -329,7 +329,7 @@ Public Class Form1
         End Try
         Try
             If LastNumber > 0 Then
-                ' LastNumber - 1 is the last position processed before the stop.
+                ' LastNumber - 1 is the position before the one the resume starts at.
                 MessageLog("Stop envoi par le menu, au mail numéro " & LastNumber - 1, True, False)
             Else
                 MessageLog("Fin de procédure", True, False)
@@ -451,8 +451,7 @@ Public Class Form1
             Dim NewNode As XmlNode
             Dim XmlDeclaration As XmlProcessingInstruction = CreateXML.CreateProcessingInstruction("xml", "version=""1.0""")
 
-            ' The declaration is inserted first so that the root element is ChildNodes(1), as
-            ' EnvoiMail expects.
+            ' The declaration is inserted first, so the root element is ChildNodes(1).
             CreateXML.InsertBefore(XmlDeclaration, CreateXML.ChildNodes.Item(0)) ' 1er Entete
             NewNode = CreateXML.CreateElement("SendMailV3")
             CreateXML.AppendChild(NewNode)

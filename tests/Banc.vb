@@ -7,8 +7,8 @@ Imports SendMailV3.SendMailV3
 ''' <summary>
 ''' What the tests share: each test's window work runs on a thread of its own, so that it gets new
 ''' default instances of Form1 and frmParam (the program's own Load then reads the settings); a timer
-''' there answers Yes to each message box, keeping its text, and fills the file dialog with
-''' FichierAOuvrir. Programme starts the built program as a user does.
+''' there answers Reponse (Yes unless a test sets it) to each message box, keeping its text, and fills
+''' the file dialog with FichierAOuvrir. Programme starts the built program as a user does.
 ''' </summary>
 Friend Module Banc
     Public Const CleProgramme As String = "Software\Bravitor\SendMailV3"
@@ -16,6 +16,7 @@ Friend Module Banc
     Public ReadOnly Boites As New List(Of String)
     Public FichierAOuvrir As String
     Public ATick As Action
+    Public Reponse As DialogResult
     Private ReadOnly Repondus As New HashSet(Of Form)
 
     ''' <summary>The parameters window of this thread (its default instance), shown.</summary>
@@ -34,6 +35,7 @@ Friend Module Banc
         Boites.Clear()
         FichierAOuvrir = Nothing
         ATick = Nothing
+        Reponse = DialogResult.Yes
         Dim Fil As New Thread(Sub()
                                   Dim Minuterie As New Windows.Forms.Timer With {.Interval = 100}
                                   AddHandler Minuterie.Tick, AddressOf Repond
@@ -62,7 +64,7 @@ Friend Module Banc
                 Case "MessageBoxForm"
                     Repondus.Add(Ouvert)
                     Boites.Add(Ouvert.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Ouvert))
-                    Ouvert.DialogResult = DialogResult.Yes
+                    Ouvert.DialogResult = Reponse
                 Case "DialogForm"
                     If FichierAOuvrir Is Nothing Then Continue For
                     Ouvert.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = FichierAOuvrir

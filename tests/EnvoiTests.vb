@@ -7,18 +7,19 @@ Public Class EnvoiTests
     End Sub
 
     <Fact>
-    Public Sub OuvrirFichier_EnvoieDepuisLePremierMailMemeApresUnArret()
+    Public Sub OuvrirFichier_EnvoieDepuisLePremierMailMemeApresUnArretEtSansDeclarationXML()
         Using Peer As New SmtpPeer()
             Peer.Refus("panne@sendmail.example") = "554 5.7.1 Relay access denied"
             Parametres(Peer.Port)
             Dim PJ = Path.Combine(Dossier, "piece.txt")
             File.WriteAllText(PJ, "piece jointe")
             Dim Arrete = Lot(0, Mail("A1", "panne@sendmail.example"), Mail("A2", "client@sendmail.example"))
-            Dim Nouveau = Lot(<SendMailV3 Expediteur="expediteur@sendmail.example" Attente="0" DeletePJ="True">
-                                  <Mail Objet="B1"><Destinataires><Destinataire Adresse="client@sendmail.example"/></Destinataires>
-                                      <PiecesJointes><PJ><%= PJ %></PJ></PiecesJointes></Mail>
-                                  <%= Mail("B2", "client@sendmail.example") %>
-                              </SendMailV3>)
+            Dim Nouveau = Path.Combine(Dossier, "sans-declaration.xml")
+            File.WriteAllText(Nouveau, <SendMailV3 Expediteur="expediteur@sendmail.example" Attente="0" DeletePJ="True">
+                                           <Mail Objet="B1"><Destinataires><Destinataire Adresse="client@sendmail.example"/></Destinataires>
+                                               <PiecesJointes><PJ><%= PJ %></PJ></PiecesJointes></Mail>
+                                           <%= Mail("B2", "client@sendmail.example") %>
+                                       </SendMailV3>.ToString())
             Fenetre(Sub(F)
                         Ouvre(F, Arrete)
                         Assert.True(F.RepriseEnvoiToolStripMenuItem.Visible)
@@ -55,14 +56,38 @@ Public Class EnvoiTests
     End Sub
 
     <Fact>
-    Public Sub Envoi_DestinataireRefuseContinue_EchecArreteEtRepriseAuMailSuivant()
+    Public Sub StopEnvoi_RefuseLEnvoiContinueSansReposerLaQuestion()
+        Using Peer As New SmtpPeer()
+            Parametres(Peer.Port)
+            Dim Fichier = Lot(1, Mail("M1", "a@sendmail.example"), Mail("M2", "b@sendmail.example"), Mail("M3", "c@sendmail.example"))
+            Fenetre(Sub(F)
+                        Reponse = DialogResult.No
+                        ATick = Sub()
+                                    If Peer.Messages().Count = 1 AndAlso Boites.Count = 0 Then F.StopEnvoiToolStripMenuItem.PerformClick()
+                                End Sub
+                        Ouvre(F, Fichier)
+                        Assert.Equal({"Voulez vous vraiment arréter l'envoi des mails"}, Boites)
+                        Assert.Equal("Fin de procédure", Noeuds(F).Last().Text)
+                    End Sub)
+            Assert.Equal({"M1", "M2", "M3"}, Peer.Objets())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Envoi_DestinataireRefuseContinue_EchecArreteEtRepriseAuMailEnEchec()
         Using Peer As New SmtpPeer()
             Peer.Refus("inconnu@sendmail.example") = "550 5.1.1 <inconnu@sendmail.example>: Recipient address rejected: User unknown"
             Peer.Refus("absent@sendmail.example") = "450 4.1.2 <absent@sendmail.example>: Recipient address rejected: Domain not found"
             Peer.Refus("panne@sendmail.example") = "554 5.7.1 Relay access denied"
             Parametres(Peer.Port)
-            Dim Fichier = Lot(0, Mail("M1", "a@sendmail.example"), Mail("M2", "inconnu@sendmail.example"),
-                              Mail("M3", "absent@sendmail.example"), Mail("M4", "panne@sendmail.example"), Mail("M5", "b@sendmail.example"))
+            Dim PJ = Path.Combine(Dossier, "releve.txt")
+            File.WriteAllText(PJ, "releve")
+            Dim Fichier = Lot(<SendMailV3 Expediteur="expediteur@sendmail.example" Attente="0" DeletePJ="True">
+                                  <%= Mail("M1", "a@sendmail.example") %><%= Mail("M2", "inconnu@sendmail.example") %><%= Mail("M3", "absent@sendmail.example") %>
+                                  <Mail Objet="M4"><Destinataires><Destinataire Adresse="panne@sendmail.example"/></Destinataires>
+                                      <PiecesJointes><PJ><%= PJ %></PJ></PiecesJointes></Mail>
+                                  <%= Mail("M5", "b@sendmail.example") %>
+                              </SendMailV3>)
             Fenetre(Sub(F)
                         Ouvre(F, Fichier)
                         Dim Mails = Noeuds(F)
@@ -70,9 +95,11 @@ Public Class EnvoiTests
                         Assert.Equal({False, True, True, True}, Mails.Take(4).Select(Function(n) n.BackColor = Color.Red))
                         Assert.Equal("ErreurSend=True", Lignes(Mails(3)).Last())
                         Assert.True(F.RepriseEnvoiToolStripMenuItem.Visible)
+                        Peer.Refus.Remove("panne@sendmail.example")
                         F.RepriseEnvoiToolStripMenuItem.PerformClick()
                     End Sub)
-            Assert.Equal({"M1", "M5"}, Peer.Objets())
+            Assert.Equal({"M1", "M4", "M5"}, Peer.Objets())
+            Assert.Equal("releve.txt", Peer.Messages()(1).Attachments.Single().ContentDisposition.FileName)
         End Using
     End Sub
 
