@@ -53,11 +53,7 @@ Public Class Form1
             End Try
         End If
         Try
-            If UseSSL Then
-                NewClientSmtp.Connect(ServeurSmtp, PortSmtp, UseSSL)
-            Else
-                NewClientSmtp.Connect(ServeurSmtp, PortSmtp, UseSSL)
-            End If
+            NewClientSmtp.Connect(ServeurSmtp, PortSmtp, UseSSL)
             ' RegTimeOut is in seconds and Timeout is in milliseconds, so 30 becomes 30000.
             NewClientSmtp.Timeout = RegTimeOut * 1000
         Catch ex As Exception
