@@ -81,7 +81,7 @@ Public Class Form1
         Dim oXmlDoc As XmlDocument
         Dim ENode As XmlNode
         Dim EAttribut As XmlAttribute
-        Dim Texte, x, Destinataires, PiecesJointes As XmlNode
+        Dim Ligne, Destinataire, NodeDetail, PieceJointe As XmlNode
         Dim NomPJ, NomDest, AdresseDest, StrNode As String
         Dim eMail As MimeMessage
         Dim BodyBuild As BodyBuilder
@@ -189,19 +189,19 @@ Public Class Form1
                                 End Select
                             Next
                             StrNode = "Etape Lecture NodeDetail"
-                            For Each Destinataires In ENode.ChildNodes
-                                Select Case Destinataires.Name
+                            For Each NodeDetail In ENode.ChildNodes
+                                Select Case NodeDetail.Name
                                     Case "Texte"
-                                        For Each Texte In Destinataires.ChildNodes
+                                        For Each Ligne In NodeDetail.ChildNodes
                                             ' Each child of Texte becomes one body line ending in
                                             ' CRLF.
-                                            Body += Texte.InnerText & vbCrLf
+                                            Body += Ligne.InnerText & vbCrLf
                                         Next
                                     Case "Destinataires"
-                                        For Each x In Destinataires.ChildNodes
+                                        For Each Destinataire In NodeDetail.ChildNodes
                                             NomDest = ""
                                             AdresseDest = ""
-                                            For Each EAttribut In x.Attributes
+                                            For Each EAttribut In Destinataire.Attributes
                                                 Select Case EAttribut.Name
                                                     Case "Nom"
                                                         NomDest = EAttribut.InnerText
@@ -219,17 +219,17 @@ Public Class Form1
                                             eMail.To.Add(New MailboxAddress(NomDest, AdresseDest))
                                         Next
                                     Case "PiecesJointes"
-                                        For Each PiecesJointes In Destinataires.ChildNodes
-                                            LstPjJointes.Add(PiecesJointes.InnerText)
+                                        For Each PieceJointe In NodeDetail.ChildNodes
+                                            LstPjJointes.Add(PieceJointe.InnerText)
                                             ' The attachment is read from disk when it is added. A
                                             ' missing file throws, and the outer handler ends the
                                             ' batch, logging StrNode as the failing stage.
-                                            BodyBuild.Attachments.Add(PiecesJointes.InnerText)
+                                            BodyBuild.Attachments.Add(PieceJointe.InnerText)
                                         Next
                                     Case "DestinataireCC"
                                         ' The whole text of the element is used as a single CC
                                         ' address.
-                                        eMail.Cc.Add(New MailboxAddress("", Destinataires.InnerText))
+                                        eMail.Cc.Add(New MailboxAddress("", NodeDetail.InnerText))
                                 End Select
                             Next
                             StrNode = "Etape Texte et Accusé"
