@@ -96,7 +96,6 @@ Public Class Form1
         Dim DeletePJ As Boolean
         Dim AdresseMailDest As String = ""
         Dim TimeOut As Integer
-        Dim PosDossier As Integer
         EnvoiMail = False
         StopEnvoi = False
         ErreurSend = False
@@ -112,8 +111,7 @@ Public Class Form1
         ' InStrRev gives the 1-based position of the last backslash, so the folder keeps its
         ' trailing backslash. For example, "C:\Lots\a.xml" gives position 8 and "C:\Lots\". With
         ' no backslash the result is empty, and SaveLog then falls back to Temp.
-        PosDossier = InStrRev(FileName, "\")
-        DossierFile = FileName.Substring(0, PosDossier)
+        DossierFile = FileName.Substring(0, InStrRev(FileName, "\"))
         ClientSmtp = ConnecteClientSMTP()
         MessageLog("SendMailV3 = " & My.Application.Info.Version.ToString, False, False)
         MessageLog("Serveur Smtp = " & ServeurSmtp, False, False)
@@ -451,7 +449,6 @@ Public Class Form1
             CreateXML.InsertBefore(XmlDeclaration, CreateXML.ChildNodes.Item(0)) ' 1er Entete
             NewNode = CreateXML.CreateElement("SendMailV3")
             CreateXML.AppendChild(NewNode)
-            NewNode = CreateXML.SelectSingleNode("SendMailV3")
             NewNode.Attributes.Append(AddAtribut(CreateXML, "Expediteur", Expediteur))
             NewNode.Attributes.Append(AddAtribut(CreateXML, "Attente", Str(60)))
             NewNode.Attributes.Append(AddAtribut(CreateXML, "DeletePJ", FormatBool(False)))

@@ -192,7 +192,6 @@ Module SendMailV3
     End Sub
     Function LireMot(ByVal NomClef As String, ByVal RegKeyCurrentUser As RegistryKey) As String
         LireMot = ""
-        Dim Tm As String
         Dim MPByte As Byte()
         Try
             MPByte = RegKeyCurrentUser.GetValue(NomClef, "")
@@ -200,10 +199,9 @@ Module SendMailV3
             Exit Function
         End Try
         Try
-            Tm = Text.Encoding.Unicode.GetString(MPByte)
+            LireMot = Text.Encoding.Unicode.GetString(MPByte)
         Catch ex As Exception
             Exit Function
         End Try
-        LireMot = Tm
     End Function
 End Module
